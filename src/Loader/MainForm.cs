@@ -1,0 +1,48 @@
+using System;
+using System.Drawing;
+using System.IO;
+using System.Net;
+using System.Windows.Forms;
+
+namespace Loader
+{
+    public partial class MainForm : Form
+    {
+        public int v = 1;
+        
+        public MainForm()
+            => InitializeComponent();
+        
+        private void CheckForUpdates_Click(object sender, EventArgs e)
+        {
+            timer1.Start();
+            const string str = "siteadı.domain/adres_devamı";
+            var webRequest2 = WebRequest.Create(str);
+            var response = webRequest2.GetResponse();
+            var streamReader = new StreamReader(response.GetResponseStream());
+            var end = streamReader.ReadToEnd();
+            var num1 = end.IndexOf("<p>") + 3;
+            var num2 = end.Substring(num1).IndexOf("</p>");
+            var newVersionBuild = end.Substring(num1, num2);
+            v = Convert.ToInt16(newVersionBuild);
+        }
+
+        private void MainForm_Load(object sender, EventArgs e)
+            => newupdate.Visible = false;
+
+        private void newupdate_Enter(object sender, EventArgs e)
+        {
+        }
+
+        private void button2_Click(object sender, EventArgs e)
+            => checkforupdates.Enabled = false;
+
+        private void timer1_Tick(object sender, EventArgs e)
+        {
+            if (v == 1)
+                return;
+            Size = new Size(305, 169);
+            newupdate.Visible = true;
+        }
+    }
+}
