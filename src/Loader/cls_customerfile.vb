@@ -141,7 +141,7 @@ Public Class cls_customerfile
     ''' Comparison ignores case. Empty cells are skipped but still counted. At most nbrLicences + 1
     ''' cells are checked.
     ''' </summary>
-    Public Function searchexpr(ByVal expr As String, ByVal rangeName As String, ByVal nbrLicences As Long) As Boolean
+    Public Overloads Function searchexpr(ByVal expr As String, ByVal rangeName As String, ByVal nbrLicences As Long) As Boolean
         Dim myValue As String
         Dim rangeCounter As Long = 0
         For Each rng As Object In myBook.Worksheets(UserSheetName).Range(rangeName)

@@ -1,0 +1,27 @@
+' Helpers shared by the tests: paths of the repository and a run of the import tool.
+Public Module Repo
+    Public Function Root() As String
+        Dim d As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until IO.File.Exists(IO.Path.Combine(d, "Loader.sln"))
+            d = IO.Path.GetDirectoryName(d.TrimEnd("/"c))
+        Loop
+        Return d
+    End Function
+
+    ''' <summary>Runs an exe under mono with MONO_IOMAP=all and returns what it printed.</summary>
+    Public Function RunExe(exe As String, ParamArray args() As String) As String
+        Dim psi As New Diagnostics.ProcessStartInfo("mono", """" & exe & """ " & String.Join(" ", args.Select(Function(a) """" & a & """"))) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardInput = True}
+        psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        Using p = Diagnostics.Process.Start(psi)
+            p.StandardInput.Close()
+            Dim out As String = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return out
+        End Using
+    End Function
+
+    Public Function ImportTool() As String
+        Return IO.Path.Combine(Root(), "ImportTool", "bin", "Debug", "net48", "ImportTool.exe")
+    End Function
+End Module
