@@ -3,14 +3,10 @@
 set -eu
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
-dotnet build Loader.sln -nologo -v q
 if [ -z "${DISPLAY:-}" ]; then
-  Xvfb :97 -screen 0 1280x1024x24 >/dev/null 2>&1 &
-  xvfb=$!
-  trap 'kill $xvfb' EXIT
-  export DISPLAY=:97
-  sleep 1
+  exec xvfb-run -a -s "-screen 0 1280x1024x24" "$0" "$@"
 fi
+dotnet build Loader.sln -nologo -v q
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
 passed=0; failed=0; rc=0
 for dll in tests/*/bin/Debug/net48/*Tests.dll; do
