@@ -110,11 +110,11 @@ Module ModMain
         Trennzeichen = ControlChars.Tab
         Console.WriteLine("Start BL-Import")
 
-        Dim sr As New IO.StreamReader(argumente.inputfilename, System.Text.Encoding.Default)
-        Dim sw As New IO.StreamWriter(argumente.inputfilename & ".out", False, System.Text.Encoding.Default)
+        Dim sr As New IO.StreamReader(argumente.inputfilename, System.Text.Encoding.GetEncoding(1252))
+        Dim sw As New IO.StreamWriter(argumente.inputfilename & ".out", False, System.Text.Encoding.GetEncoding(1252)) With {.NewLine = vbCrLf}
 
 
-        If IO.File.Exists(params.TMPPath & "\" & argumente.Typ & "_scriptfile.sql") = True Then
+        If IO.File.Exists(params.TMPPath & "\" & argumente.Typ & "_Scriptfile.sql") = True Then
             FileOpen(1, params.TMPPath & "\" & argumente.Typ & "_Scriptfile.sql", OpenMode.Append)
         Else
             FileOpen(1, params.TMPPath & "\" & argumente.Typ & "_Scriptfile.sql", OpenMode.Output)
@@ -170,11 +170,11 @@ Module ModMain
         Trennzeichen = ControlChars.Tab
         Console.WriteLine("Start BL1-Import")
 
-        Dim sr As New IO.StreamReader(argumente.inputfilename, System.Text.Encoding.Default)
-        Dim sw As New IO.StreamWriter(argumente.inputfilename & ".out", False, System.Text.Encoding.Default)
+        Dim sr As New IO.StreamReader(argumente.inputfilename, System.Text.Encoding.GetEncoding(1252))
+        Dim sw As New IO.StreamWriter(argumente.inputfilename & ".out", False, System.Text.Encoding.GetEncoding(1252)) With {.NewLine = vbCrLf}
 
 
-        If IO.File.Exists(params.TMPPath & "\" & argumente.Typ & "_scriptfile.sql") = True Then
+        If IO.File.Exists(params.TMPPath & "\" & argumente.Typ & "_Scriptfile.sql") = True Then
             FileOpen(1, params.TMPPath & "\" & argumente.Typ & "_Scriptfile.sql", OpenMode.Append)
         Else
             FileOpen(1, params.TMPPath & "\" & argumente.Typ & "_Scriptfile.sql", OpenMode.Output)
@@ -223,11 +223,11 @@ Module ModMain
         Trennzeichen = ControlChars.Tab
         Console.WriteLine("Start EDOKA-Partner-Import")
 
-        Dim sr As New IO.StreamReader(argumente.inputfilename, System.Text.Encoding.Default)
-        Dim sw As New IO.StreamWriter(argumente.inputfilename & ".out", False, System.Text.Encoding.Default)
+        Dim sr As New IO.StreamReader(argumente.inputfilename, System.Text.Encoding.GetEncoding(1252))
+        Dim sw As New IO.StreamWriter(argumente.inputfilename & ".out", False, System.Text.Encoding.GetEncoding(1252)) With {.NewLine = vbCrLf}
 
 
-        If IO.File.Exists(params.TMPPath & "\" & argumente.Typ & "_scriptfile.sql") = True Then
+        If IO.File.Exists(params.TMPPath & "\" & argumente.Typ & "_Scriptfile.sql") = True Then
             FileOpen(1, params.TMPPath & "\" & argumente.Typ & "_Scriptfile.sql", OpenMode.Append)
         Else
             FileOpen(1, params.TMPPath & "\" & argumente.Typ & "_Scriptfile.sql", OpenMode.Output)
@@ -633,8 +633,8 @@ Module ModMain
 
 
 
-        sr = New IO.StreamReader(argumente.inputfilename, System.Text.Encoding.Default)
-        sw = New IO.StreamWriter(argumente.inputfilename & ".out", False, System.Text.Encoding.Default)
+        sr = New IO.StreamReader(argumente.inputfilename, System.Text.Encoding.GetEncoding(1252))
+        sw = New IO.StreamWriter(argumente.inputfilename & ".out", False, System.Text.Encoding.GetEncoding(1252)) With {.NewLine = vbCrLf}
 
         If IO.File.Exists(params.TMPPath & "\" & argumente.Typ & "_Scriptfile.sql") = True Then
             FileOpen(1, params.TMPPath & "\" & argumente.Typ & "_Scriptfile.sql", OpenMode.Append)
@@ -700,8 +700,8 @@ Module ModMain
 
 
 
-        sr = New IO.StreamReader(argumente.inputfilename, System.Text.Encoding.Default)
-        sw = New IO.StreamWriter(argumente.inputfilename & ".out", False, System.Text.Encoding.Default)
+        sr = New IO.StreamReader(argumente.inputfilename, System.Text.Encoding.GetEncoding(1252))
+        sw = New IO.StreamWriter(argumente.inputfilename & ".out", False, System.Text.Encoding.GetEncoding(1252)) With {.NewLine = vbCrLf}
 
         If IO.File.Exists(params.TMPPath & "\" & argumente.Typ & "_Scriptfile.sql") = True Then
             FileOpen(1, params.TMPPath & "\" & argumente.Typ & "_Scriptfile.sql", OpenMode.Append)
@@ -819,8 +819,8 @@ Module ModMain
 
 
 
-        sr = New IO.StreamReader(argumente.inputfilename, System.Text.Encoding.Default)
-        sw = New IO.StreamWriter(argumente.inputfilename & ".out", False, System.Text.Encoding.Default)
+        sr = New IO.StreamReader(argumente.inputfilename, System.Text.Encoding.GetEncoding(1252))
+        sw = New IO.StreamWriter(argumente.inputfilename & ".out", False, System.Text.Encoding.GetEncoding(1252)) With {.NewLine = vbCrLf}
 
         If IO.File.Exists(params.TMPPath & "\" & argumente.Typ & "_Scriptfile.sql") = True Then
             FileOpen(1, params.TMPPath & "\" & argumente.Typ & "_Scriptfile.sql", OpenMode.Append)
@@ -1090,9 +1090,9 @@ Module ModMain
             second = s.Substring(17, 2)
             ' Characters 0, 5, 8, 11, 14 and 17 are read whatever the separators are, so the input
             ' must be laid out like yyyy-MM-dd HH:mm:ss. The rebuilt dd.MM.yyyy text is then
-            ' parsed by CDate under the current culture.
+            ' parsed in that exact layout, whatever the current culture.
             s = day & "." & month & "." & year & " " & hour & ":" & minute & ":" & second
-            timestamp = CDate(s)
+            timestamp = DateTime.ParseExact(s, "dd.MM.yyyy HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
             ' Only addhours = 0 shifts the time, by two hours; any other value keeps the time as
             ' parsed. With addhours 0, 23:30:00 becomes 01:30:00, and the day, month or year moves
             ' on with it.
@@ -1115,7 +1115,7 @@ Module ModMain
             Return s
 
         Catch
-            ' If a Substring fails, the input comes back unchanged. If only CDate fails, s already
+            ' If a Substring fails, the input comes back unchanged. If only parsing fails, s already
             ' holds the rearranged dd.MM.yyyy text, and that is what is returned.
             Return s
         End Try
@@ -1293,8 +1293,8 @@ Module ModMain
         Console.WriteLine("Start Doktype-Bearbeitung: " & Now())
 
 
-        Dim sr As New IO.StreamReader(argumente.inputfilename, System.Text.Encoding.Default)
-        Dim sw As New IO.StreamWriter(argumente.inputfilename & ".out", False, System.Text.Encoding.Default)
+        Dim sr As New IO.StreamReader(argumente.inputfilename, System.Text.Encoding.GetEncoding(1252))
+        Dim sw As New IO.StreamWriter(argumente.inputfilename & ".out", False, System.Text.Encoding.GetEncoding(1252)) With {.NewLine = vbCrLf}
 
 
         If IO.File.Exists(params.TMPPath & "\" & argumente.Typ & "_Scriptfile.sql") = True Then
@@ -1361,8 +1361,8 @@ Module ModMain
         Console.WriteLine("Start Doktype-Bearbeitung: " & Now())
 
 
-        Dim sr As New IO.StreamReader(argumente.inputfilename, System.Text.Encoding.Default)
-        Dim sw As New IO.StreamWriter(argumente.inputfilename & ".out", False, System.Text.Encoding.Default)
+        Dim sr As New IO.StreamReader(argumente.inputfilename, System.Text.Encoding.GetEncoding(1252))
+        Dim sw As New IO.StreamWriter(argumente.inputfilename & ".out", False, System.Text.Encoding.GetEncoding(1252)) With {.NewLine = vbCrLf}
 
 
         If IO.File.Exists(params.TMPPath & "\" & argumente.Typ & "_Scriptfile.sql") = True Then
@@ -1439,9 +1439,9 @@ Module ModMain
         Console.WriteLine("Start Doktype-Bearbeitung: " & Now())
 
 
-        Dim sr As New IO.StreamReader(argumente.inputfilename, System.Text.Encoding.Default)
+        Dim sr As New IO.StreamReader(argumente.inputfilename, System.Text.Encoding.GetEncoding(1252))
 
-        Dim sw As New IO.StreamWriter(argumente.inputfilename & ".out", False, System.Text.Encoding.Default)
+        Dim sw As New IO.StreamWriter(argumente.inputfilename & ".out", False, System.Text.Encoding.GetEncoding(1252)) With {.NewLine = vbCrLf}
 
 
         If IO.File.Exists(params.TMPPath & "\" & argumente.Typ & "_Scriptfile.sql") = True Then
@@ -1526,8 +1526,8 @@ Module ModMain
         Console.WriteLine("Start Doktype-Bearbeitung: " & Now())
 
 
-        Dim sr As New IO.StreamReader(argumente.inputfilename, System.Text.Encoding.Default)
-        Dim sw As New IO.StreamWriter(argumente.inputfilename & ".out", False, System.Text.Encoding.Default)
+        Dim sr As New IO.StreamReader(argumente.inputfilename, System.Text.Encoding.GetEncoding(1252))
+        Dim sw As New IO.StreamWriter(argumente.inputfilename & ".out", False, System.Text.Encoding.GetEncoding(1252)) With {.NewLine = vbCrLf}
 
         If IO.File.Exists(params.TMPPath & "\" & argumente.Typ & "_Scriptfile.sql") = True Then
             FileOpen(1, params.TMPPath & "\" & argumente.Typ & "_Scriptfile.sql", OpenMode.Append)
@@ -1596,8 +1596,8 @@ Module ModMain
         Console.WriteLine("Start Doktype-Bearbeitung: " & Now())
 
 
-        Dim sr As New IO.StreamReader(argumente.inputfilename, System.Text.Encoding.Default)
-        Dim sw As New IO.StreamWriter(argumente.inputfilename & ".out", False, System.Text.Encoding.Default)
+        Dim sr As New IO.StreamReader(argumente.inputfilename, System.Text.Encoding.GetEncoding(1252))
+        Dim sw As New IO.StreamWriter(argumente.inputfilename & ".out", False, System.Text.Encoding.GetEncoding(1252)) With {.NewLine = vbCrLf}
 
 
         If IO.File.Exists(params.TMPPath & "\" & argumente.Typ & "_Scriptfile.sql") = True Then
