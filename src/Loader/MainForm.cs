@@ -1,4 +1,5 @@
 using System;
+using System.Configuration;
 using System.Drawing;
 using System.IO;
 using System.Net;
@@ -16,7 +17,7 @@ namespace Loader
         private void CheckForUpdates_Click(object sender, EventArgs e)
         {
             timer1.Start();
-            const string str = "siteadı.domain/adres_devamı";
+            var str = ConfigurationManager.AppSettings["UpdatePage"];
             var webRequest2 = WebRequest.Create(str);
             var response = webRequest2.GetResponse();
             var streamReader = new StreamReader(response.GetResponseStream());
