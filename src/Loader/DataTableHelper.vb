@@ -12,7 +12,7 @@ Public Class DataTableHelper
     ''' </summary>
     Public Shared Sub ProduceCSV(dt As DataTable, httpStream As TextWriter, WriteHeader As Boolean)
         If WriteHeader Then
-            Dim aryColumnNames As String() = New String(dt.Columns.Count) {}
+            Dim aryColumnNames As String() = New String(dt.Columns.Count - 1) {}
 
             For iColumn As Integer = 0 To dt.Columns.Count - 1
                 aryColumnNames(iColumn) = dt.Columns(iColumn).ColumnName
@@ -23,7 +23,7 @@ Public Class DataTableHelper
         End If
 
         For iRow As Integer = 0 To dt.Rows.Count - 1
-            Dim aryFields As String() = New String(dt.Columns.Count) {}
+            Dim aryFields As String() = New String(dt.Columns.Count - 1) {}
 
             For iColumn As Integer = 0 To dt.Columns.Count - 1
                 Dim o As Object = dt.Rows(iRow)(iColumn)
