@@ -230,8 +230,9 @@ Module utils
         Dim mailToCmd As String = "mailto:" & EmailAddress & "?subject=" & Subject & "&body=" & Body
 
         Try
-            ' Open the users preferred mail program with our command
-            System.Diagnostics.Process.Start(mailToCmd)
+            ' Open the users preferred mail program with our command (through xdg-open: Mono's
+            ' shell execute of a mailto: address fails even where xdg-open is on the PATH)
+            System.Diagnostics.Process.Start("xdg-open", Chr(34) & mailToCmd & Chr(34))
         Catch ex As Exception
             sRes = False
             Throw New Exception("E-Mail Nachricht konnte nicht im Postausgang erstellt werden.")
