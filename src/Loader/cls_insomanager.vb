@@ -16,7 +16,8 @@ Public Class cls_insomanager
     End Sub
     Public Sub open()
         Dim myXl As New cls_excelfile(steuerungsfile, True)
-        myXl.passDataDir(myCustomer, user)
+        ' Callers that set only a role (activation, sale confirmation) start as the current user.
+        myXl.passDataDir(myCustomer, If(user, New cls_user() With {.role = myRole}))
     End Sub
 
     Public Function getFilename() As String
