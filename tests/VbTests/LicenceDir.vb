@@ -15,6 +15,18 @@ Public MustInherit Class LicenceDir
         IO.Directory.CreateDirectory(IO.Path.Combine(dir, "LicAdmin"))
     End Sub
 
+    ''' <summary>Opens the main application; returns what the Excel stand-in printed.</summary>
+    Protected Shared Function MainApplicationRun(ins As cls_insomanager) As String
+        Dim out As New IO.StringWriter(), was As IO.TextWriter = Console.Out
+        Console.SetOut(out)
+        Try
+            ins.open()
+        Finally
+            Console.SetOut(was)
+        End Try
+        Return out.ToString()
+    End Function
+
     Protected Overridable Sub Finish()
     End Sub
 

@@ -122,14 +122,7 @@ Public Class LicenceFileTests
         InstallSettings()
         Dim ins As New cls_insomanager(New cls_customer With {.apptype = "3", .license = "5", .version = "8", .encryption = "on"})
         ins.setUser(New cls_user(user) With {.firstname = "Ich", .lastname = "C", .role = "Leitung"})
-        Dim out As New IO.StringWriter(), was As IO.TextWriter = Console.Out
-        Console.SetOut(out)
-        Try
-            ins.open()
-        Finally
-            Console.SetOut(was)
-        End Try
-        Assert.Contains("Run organizeStartup(" & dir & ", " & user & ", Ich, C, Leitung, 3, 5, 8, on)", out.ToString())
+        Assert.Contains("Run organizeStartup(" & dir & ", " & user & ", Ich, C, Leitung, 3, 5, 8, on)", MainApplicationRun(ins))
     End Sub
 
     <Fact>

@@ -209,13 +209,6 @@ Public Class ScreenTests
     Public Sub MainApplicationStartsWithTheRoleSetAfterActivation()
         Dim ins As New cls_insomanager(New cls_customer With {.apptype = "1", .license = "1", .version = "8", .encryption = "on"})
         ins.setRole("Leitung")
-        Dim out As New IO.StringWriter(), was As IO.TextWriter = Console.Out
-        Console.SetOut(out)
-        Try
-            ins.open()
-        Finally
-            Console.SetOut(was)
-        End Try
-        Assert.Contains("Run organizeStartup(" & dir & ", " & user & ", , , Leitung, 1, 1, 8, on)", out.ToString())
+        Assert.Contains("Run organizeStartup(" & dir & ", " & user & ", , , Leitung, 1, 1, 8, on)", MainApplicationRun(ins))
     End Sub
 End Class
