@@ -285,7 +285,7 @@ Module ModMain
         Dim countin As Integer = 0
         Console.WriteLine("Start ZV-Bearbeitung: " & Now())
         sr = New IO.StreamReader(argumente.inputfilename)
-        sw = New IO.StreamWriter(argumente.inputfilename & ".out")
+        sw = New IO.StreamWriter(argumente.inputfilename & ".out") With {.NewLine = vbCrLf}
 
         If IO.File.Exists(params.TMPPath & "\" & argumente.Typ & "_Scriptfile.sql") = True Then
             FileOpen(1, params.TMPPath & "\" & argumente.Typ & "_Scriptfile.sql", OpenMode.Append)
@@ -884,8 +884,8 @@ Module ModMain
 
 
 
-        sr = New IO.StreamReader(argumente.inputfilename, System.Text.Encoding.Default)
-        sw = New IO.StreamWriter(argumente.inputfilename & ".out", False, System.Text.Encoding.Default)
+        sr = New IO.StreamReader(argumente.inputfilename, System.Text.Encoding.GetEncoding(1252))
+        sw = New IO.StreamWriter(argumente.inputfilename & ".out", False, System.Text.Encoding.GetEncoding(1252)) With {.NewLine = vbCrLf}
 
         If IO.File.Exists(params.TMPPath & "\" & argumente.Typ & "_Scriptfile.sql") = True Then
             FileOpen(1, params.TMPPath & "\" & argumente.Typ & "_Scriptfile.sql", OpenMode.Append)
@@ -986,12 +986,12 @@ Module ModMain
 
         absoluteurl = AppDomain.CurrentDomain.BaseDirectory
         Console.WriteLine("Start HOST-Bearbeitung: " & Now())
-        sr = New IO.StreamReader(argumente.inputfilename, System.Text.Encoding.Default)
-        sw = New IO.StreamWriter(argumente.inputfilename & ".out", False, System.Text.Encoding.Default)
+        sr = New IO.StreamReader(argumente.inputfilename, System.Text.Encoding.GetEncoding(1252))
+        sw = New IO.StreamWriter(argumente.inputfilename & ".out", False, System.Text.Encoding.GetEncoding(1252)) With {.NewLine = vbCrLf}
         ' Both scripts are opened for append, so statements from earlier runs stay ahead of the
         ' new ones.
-        sw1 = New IO.StreamWriter(absoluteurl & "\HOST2_insert_all.sql", True, System.Text.Encoding.Default)
-        sw2 = New IO.StreamWriter(absoluteurl & "\HOST2_update_all.sql", True, System.Text.Encoding.Default)
+        sw1 = New IO.StreamWriter(absoluteurl & "\HOST2_insert_all.sql", True, System.Text.Encoding.GetEncoding(1252))
+        sw2 = New IO.StreamWriter(absoluteurl & "\HOST2_update_all.sql", True, System.Text.Encoding.GetEncoding(1252))
 
 
         ' The script file is only created or opened here and then closed without a line, so HOST2

@@ -92,7 +92,7 @@ Public Class ImportDbJobTests
     End Function
 
     Private Function Field(outFile As String, line As Integer, index As Integer) As String
-        Return IO.File.ReadAllLines(outFile)(line).Split(ControlChars.Tab)(index)
+        Return IO.File.ReadAllText(outFile).Split({vbCrLf}, StringSplitOptions.None)(line).Split(ControlChars.Tab)(index)
     End Function
 
     Private Function ZvLine(partner As String, contract As String) As Object()
