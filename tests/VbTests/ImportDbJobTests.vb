@@ -52,15 +52,7 @@ Public Class DbStandIn
     Public Function Tool(name As String, Optional zvCatalog As String = "EDOKA_ZV") As String
         Dim d As String = IO.Path.Combine(Dir, name)
         IO.Directory.CreateDirectory(d)
-        Dim built As String = IO.Path.GetDirectoryName(ImportTool())
-        For Each f In {"ImportTool.exe", "ImportTool.exe.config"}
-            IO.File.Copy(IO.Path.Combine(built, f), IO.Path.Combine(d, f))
-        Next
-        Dim xml As String = IO.File.ReadAllText(IO.Path.Combine(built, "Parameters.xml"))
-        xml = xml.Replace("127.0.0.1,14330", "127.0.0.1," & Port).Replace("Catalog=EDOKA_ZV", "Catalog=" & zvCatalog)
-        xml = Text.RegularExpressions.Regex.Replace(xml, "<TMPPath>.*</TMPPath>", "<TMPPath>" & d & "</TMPPath>")
-        IO.File.WriteAllText(IO.Path.Combine(d, "Parameters.xml"), xml)
-        Return IO.Path.Combine(d, "ImportTool.exe")
+        Return CopyImportTool(d, d, "127.0.0.1,14330", "127.0.0.1," & Port, "Catalog=EDOKA_ZV", "Catalog=" & zvCatalog)
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -10,12 +10,7 @@ Public Class ImportToolCopy
 
     Public Sub New()
         IO.Directory.CreateDirectory(TmpPath)
-        Dim bin As String = IO.Path.GetDirectoryName(ImportTool())
-        IO.File.Copy(ImportTool(), Exe)
-        Dim xml As New Xml.XmlDocument()
-        xml.Load(IO.Path.Combine(bin, "Parameters.xml"))
-        xml.SelectSingleNode("/Configuration/TMPPath").InnerText = TmpPath
-        xml.Save(IO.Path.Combine(Dir, "Parameters.xml"))
+        CopyImportTool(Dir, TmpPath)
     End Sub
 
     ''' <summary>Writes the lines (CR LF) as the input file of a run and returns its path.</summary>
