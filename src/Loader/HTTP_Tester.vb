@@ -88,7 +88,7 @@ Public Class HTTP_Tester
     ''' and displayActivation as an error reported by the server.
     ''' </summary>
     Private Function wrapError(errText As String) As String
-        Return "{" + Chr(34) + "anError" + Chr(34) + ":" + Chr(34) + errText + Chr(34) + "}"
+        Return "{" + Chr(34) + "anError" + Chr(34) + ":" + serialiser.Serialize(errText) + "}"
     End Function
 
     Private Sub displayActivation(jsonText As String)
@@ -130,8 +130,8 @@ Public Class HTTP_Tester
         ' Create a new StringBuilder object, passing your parameters in query 
         ' string format. 
         data = New StringBuilder()
-        ' The server receives the JSON as the value of form field 0.
-        data.Append("0=" + jsonText)
+        ' The server receives the JSON, URL-encoded, as the value of form field 0.
+        data.Append("0=" + HttpUtility.UrlEncode(jsonText))
 
         ' Convert your data string to a byte array. 
         byteData = UTF8Encoding.UTF8.GetBytes(data.ToString())
@@ -181,6 +181,8 @@ Public Class HTTP_Tester
         ' Everything before the first "{" and after the last "}" is cut off. For x{"a":1}y the
         ' start is 1, the last "}" is at 7, and the length is 7, giving {"a":1}.
         length_json = ar.LastIndexOf("}") - begin_json + 1
+        ' A reply without braces, such as an empty line or an HTML page, is shown as an error.
+        If begin_json < 0 OrElse length_json < 2 Then Return wrapError("Die Antwort des Servers ist ungültig.")
         js2 = ar.Substring(begin_json, length_json)
         Return ar.Substring(begin_json, length_json)
     End Function

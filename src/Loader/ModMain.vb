@@ -123,6 +123,7 @@ Module ModMain
         ' it sits in a string literal. BULK INSERT reads '\n' as CR LF, which is what WriteLine
         ' writes.
         WriteLine(1, "bulk insert tmpbl1 from '" & sql_text(argumente.inputfilename) & ".out" & "' with (FIELDTERMINATOR = '\t',ROWTERMINATOR = '\n', codepage='850')")
+        FileClose(1)
 
 
         While sr.EndOfStream = False
@@ -180,6 +181,7 @@ Module ModMain
             FileOpen(1, params.TMPPath & "\" & argumente.Typ & "_Scriptfile.sql", OpenMode.Output)
         End If
         WriteLine(1, "bulk insert tmpbl1 from '" & sql_text(argumente.inputfilename) & ".out" & "' with (FIELDTERMINATOR = '\t',ROWTERMINATOR = '\n', codepage='850')")
+        FileClose(1)
 
 
         While sr.EndOfStream = False
@@ -233,6 +235,7 @@ Module ModMain
             FileOpen(1, params.TMPPath & "\" & argumente.Typ & "_Scriptfile.sql", OpenMode.Output)
         End If
         WriteLine(1, "bulk insert tmpbl1 from '" & sql_text(argumente.inputfilename) & ".out" & "' with (FIELDTERMINATOR = '\t',ROWTERMINATOR = '\n', codepage='850')")
+        FileClose(1)
 
 
         While sr.EndOfStream = False
@@ -360,9 +363,9 @@ Module ModMain
             ' After all source fields come the load time (Now, in the current culture's format),
             ' the result date and the amount.
             ss = ss & Now & Trennzeichen
-            ' The result_ad date is used only when result_file_timestamp is exactly one space.
-            ' Otherwise result_file_timestamp is used, with a midnight time.
-            If arr(10) = " " Then
+            ' The result_ad date is used only when result_file_timestamp was the no-date value and
+            ' so is empty. Otherwise result_file_timestamp is used, with a midnight time.
+            If arr(10) = "" Then
                 ss = ss & arr(18) & " 00:00:00" & Trennzeichen
             Else
                 ss = ss & arr(10) & " 00:00:00" & Trennzeichen

@@ -37,14 +37,14 @@ Public Class cls_excelfile
         myExcel.Visible = True
         myExcel.DisplayAlerts = False
         myBooks = myExcel.Workbooks
-        myBook = myBooks.Open(wb, , , , , , , , , , False)
+        myBook = myBooks.Open(wb, , ro, , , , , , , , False)
     End Sub
     Public Sub New(wb As Object, ws As Object, ro As Object)
         myExcel = New Excel.Application
         myExcel.DisplayAlerts = False
         myExcel.Visible = True
         myBooks = myExcel.Workbooks
-        myBook = myBooks.Open(wb)
+        myBook = myBooks.Open(wb, , ro)
         mySheet = myBook.Worksheets(ws)
         mySheet.Activate()
     End Sub
@@ -101,8 +101,9 @@ Public Class cls_excelfile
         Dim col As Long
 
         rng = mySheet.UsedRange
-        row = a.GetUpperBound(0)
-        col = a.GetUpperBound(1)
+        ' Counts less one: a 0-based or a 1-based array fills just the cells it holds.
+        row = a.GetLength(0) - 1
+        col = a.GetLength(1) - 1
 
         Dim titleCols = New String(a.GetUpperBound(1) - 1) {}
         mySheet.UsedRange.ClearContents()

@@ -15,6 +15,8 @@ Public Class cls_insomanager
         Me.myCustomer = mCustomer
     End Sub
     Public Sub open()
+        ' A missing control workbook was already reported by the constructor.
+        If IO.File.Exists(steuerungsfile) = False Then Exit Sub
         Dim myXl As New cls_excelfile(steuerungsfile, True)
         ' Callers that set only a role (activation, sale confirmation) start as the current user.
         myXl.passDataDir(myCustomer, If(user, New cls_user() With {.role = myRole}))

@@ -22,7 +22,7 @@ Public Class frm_userForm
     '*******************************************************************************************
     Private Sub frm_userForm_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
         ' Runs on every close, including cancel, so the calling form reappears either way.
-        Me.sentForm.Show()
+        Me.sentForm?.Show()
     End Sub
     '*******************************************************************************************
     Private Sub frm_userForm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -71,11 +71,15 @@ Public Class frm_userForm
             Exit Sub
         End If
         Dim bSuccess = customerFile.setUsers(DataGridView1)
+        If bSuccess = False Then
+            MessageBox.Show("Die Benutzer konnten nicht in die Datei lizenzdat.xls geschrieben werden.", "Achtung!")
+            Exit Sub
+        End If
         ' The grid is written first, then saved, then the calling form is updated before it is
         ' shown again.
         customerFile.saveOnly()
-        sentForm.usedLicUpdate()
-        sentForm.Show()
+        sentForm?.usedLicUpdate()
+        sentForm?.Show()
         Me.Close()
     End Sub
     '*******************************************************************************************

@@ -211,10 +211,13 @@ Module utils
                                     & "Bitte löschen Sie den folgenden File manuell." & vbNewLine _
                                     & customerFileNameOld, "Achtung")
                 End Try
+            Else
+                Return False
             End If
 
         Catch ex As Exception
             MessageBox.Show("Es gibt ein Problem beim Migrieren der alten Kundendatei!" & vbNewLine & ex.Message, "Achtung")
+            If Not obj Is Nothing Then obj.closeAndQuit()
             Return False
         End Try
 

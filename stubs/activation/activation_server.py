@@ -1,7 +1,7 @@
 #!/usr/bin/env python3
 """Stand-in for the licence activation server (https). A licence server stand-in: it reads the
-posted activation request and always refuses it, with the error text in the JSON field anError
-that the licence manager shows. Usage: activation_server.py CERTFILE KEYFILE [PORT]"""
+posted activation request, logs it on stderr and always refuses it, with the error text in the
+JSON field anError that the licence manager shows. Usage: activation_server.py CERTFILE KEYFILE [PORT]"""
 import http.server, json, ssl, sys, urllib.parse
 
 
@@ -11,6 +11,7 @@ class Handler(http.server.BaseHTTPRequestHandler):
         form = urllib.parse.parse_qs(body)
         try:
             request = json.loads(form['0'][0])
+            self.log_message('request %s', json.dumps(request, ensure_ascii=False))
             answer = dict(request, activationCode='',
                           anError='Der Freigabecode %s wurde nicht freigegeben.' % request.get('confirmationCode'))
         except (KeyError, ValueError):

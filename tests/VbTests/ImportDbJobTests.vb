@@ -94,12 +94,15 @@ Public Class ImportDbJobTests
     <Fact>
     Public Sub ZvLooksUpBlankPartnerNumbersThroughTheProcedure()
         Dim exe As String = db.Tool("zv")
-        Dim file As String = Input(exe, 19, ZvLine("", "VV-1001"), ZvLine("", "VV-9999"), ZvLine("777", "VV-1001"))
-        Assert.Contains("Anzahl Datensätze geschrieben:3", RunExe(exe, "ZV", file))
+        Dim file As String = Input(exe, 19, ZvLine("", "VV-1001"), ZvLine("", "VV-9999"), ZvLine("777", "VV-1001"),
+                                   {10, "1969-12-31", 12, "5", 13, "777", 18, "2026-03-16"})
+        Assert.Contains("Anzahl Datensätze geschrieben:4", RunExe(exe, "ZV", file))
         Assert.Equal("000012345", Field(file & ".out", 0, 13)) ' found, padded to nine digits
         Assert.Equal("", Field(file & ".out", 1, 13))          ' the procedure's 0: not found
         Assert.Equal("777", Field(file & ".out", 2, 13))       ' given, not looked up
         Assert.Equal("123.45", Field(file & ".out", 0, 21))
+        Assert.Equal("15.03.2026 00:00:00", Field(file & ".out", 0, 20))
+        Assert.Equal("16.03.2026 00:00:00", Field(file & ".out", 3, 20)) ' no result_file_timestamp: result_ad
         Assert.Contains("bulk insert tmpzv from '" & file & ".out'", IO.File.ReadAllText(IO.Path.Combine(IO.Path.GetDirectoryName(exe), "ZV_Scriptfile.sql")))
     End Sub
 

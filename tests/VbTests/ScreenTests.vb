@@ -126,7 +126,7 @@ Public Class ScreenTests
     Public Sub OnlineActivationShowsTheServersRefusal()
         Dim cert As String = IO.Path.Combine(Root(), "stubs", "activation", "cert")
         Dim psi As New Diagnostics.ProcessStartInfo("python3", String.Join(" ", IO.Path.Combine(Root(), "stubs", "activation", "activation_server.py"),
-            IO.Path.Combine(cert, "server.crt"), IO.Path.Combine(cert, "server.key"))) With {.UseShellExecute = False}
+            IO.Path.Combine(cert, "server.crt"), IO.Path.Combine(cert, "server.key"))) With {.UseShellExecute = False, .RedirectStandardError = True}
         Using server = Diagnostics.Process.Start(psi)
             Try
                 Threading.Thread.Sleep(1000)
@@ -134,14 +134,21 @@ Public Class ScreenTests
                 t.Show()
                 Click(t.Start)
                 Assert.Equal({"Bitte geben Sie eine gültige E-Mail Adresse ein!"}, boxes)
-                t.t_userEmail_send.Text = "a@b.example"
+                t.t_userEmail_send.Text = "a+b@b.example"
                 Click(t.Start)
                 Assert.True(t.anError.Visible)
                 Assert.StartsWith("Der Freigabecode 12345-ABCD-EFGH wurde nicht freigegeben.", t.anError.Text)
                 Assert.Equal("", t.t_activationCode_rec.Text)
+                ' A reply that holds no JSON is shown as an error, not as an activation.
+                Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+                Dim reply As Object = GetType(HTTP_Tester).GetMethod("extractJSON", flags).Invoke(t, {"<html>"})
+                GetType(HTTP_Tester).GetMethod("displayActivation", flags).Invoke(t, {reply})
+                Assert.StartsWith("Die Antwort des Servers ist ungültig.", t.anError.Text)
             Finally
                 server.Kill()
             End Try
+            ' The address reaches the server as it was typed.
+            Assert.Contains("""userEmail"": ""a+b@b.example""", server.StandardError.ReadToEnd())
         End Using
     End Sub
 
@@ -200,6 +207,11 @@ Public Class ScreenTests
         Assert.Equal("Alle eingetragenen Benutzer müssen eine Rolle zugewiesen bekommen.", boxes(2))
         Assert.True(admin.Visible)
         Assert.Equal("2", admin.txt_usedLic.Text)
+        ' A user form made without a calling form closes on its own.
+        Dim alone As New frm_userForm(c, file)
+        alone.Show()
+        alone.Close()
+        Assert.True(alone.IsDisposed)
         admin.Close()
         Dim dt As DataTable = New cls_customerfile(fn).getUsers("3")
         Assert.Equal({user & " Leitung", "anna Sekretariat"}, dt.Rows.Cast(Of DataRow).Select(Function(r) r(0) & " " & r(3)))
