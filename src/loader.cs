@@ -54,7 +54,7 @@ public class Loader : ILoader
       foreach (Type t in types)
       {
         IList interfaces = t.GetInterfaces();
-        if (interfaces.Contains(typeof(ICustomSearch)))
+        if (interfaces.Contains(typeof(ICustomSearch)) && !t.IsAbstract)
         {
           ICustomSearch inst = (ICustomSearch)Activator.CreateInstance(t);
           searches_.Add(inst);

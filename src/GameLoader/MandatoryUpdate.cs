@@ -57,7 +57,7 @@ namespace GameLoader {
                 worker.SetApartmentState(ApartmentState.STA);
                 worker.Start();
                 // Blocks until RunUpdate posts a Close, because the window offers the user no way
-                // to close it.
+                // to close it and refuses the keyboard's close until then.
                 window.ShowDialog();
                 // Exiting releases the running executable so the started updater, which was given
                 // this process id, can work on it; after a failure the method returns and startup
@@ -94,7 +94,7 @@ namespace GameLoader {
         }
 
         private class ProgressWindow : Form {
-            public bool HandedOff;
+            public bool HandedOff, Finished;
             private readonly Label title = new Label();
             private readonly ProgressBar bar = new ProgressBar();
             private readonly Label status = new Label();
@@ -122,6 +122,11 @@ namespace GameLoader {
                 bar.SetBounds(20, 52, ClientSize.Width - 40, 22);
 
                 Controls.AddRange(new Control[] { title, bar, status });
+            }
+
+            protected override void OnFormClosing(FormClosingEventArgs e) {
+                if (!Finished && e.CloseReason == CloseReason.UserClosing) e.Cancel = true;
+                base.OnFormClosing(e);
             }
 
             public void UpdateProgress(long received, long total) {
@@ -185,13 +190,13 @@ namespace GameLoader {
                 handedOff = true;
                 // Only this posted Close sets HandedOff true, which makes RunSyncCore exit the
                 // process.
-                ui.Post(delegate(object _) { window.HandedOff = true; window.Close(); }, null);
+                ui.Post(delegate(object _) { window.HandedOff = true; window.Finished = true; window.Close(); }, null);
             } catch (Exception ex) {
                 string message = ex.Message;
                 ui.Post(delegate(object _) {
                     MessageBox.Show(window, "Не удалось установить обязательное обновление лоадера.\n\n" + message + "\n\nЗакройте лоадер и попробуйте снова.",
                         "Loader", MessageBoxButtons.OK, MessageBoxIcon.Error);
-                    window.HandedOff = false; window.Close();
+                    window.HandedOff = false; window.Finished = true; window.Close();
                 }, null);
             } finally {
                 // The temp directory is kept after a hand-off because updater.exe and the verified

@@ -22,10 +22,16 @@ namespace Loader
             var response = webRequest2.GetResponse();
             var streamReader = new StreamReader(response.GetResponseStream());
             var end = streamReader.ReadToEnd();
+            response.Close();
             var num1 = end.IndexOf("<p>") + 3;
+            if (num1 < 3)
+                return;
             var num2 = end.Substring(num1).IndexOf("</p>");
+            if (num2 < 0)
+                return;
             var newVersionBuild = end.Substring(num1, num2);
-            v = Convert.ToInt16(newVersionBuild);
+            if (short.TryParse(newVersionBuild, out var build))
+                v = build;
         }
 
         private void MainForm_Load(object sender, EventArgs e)

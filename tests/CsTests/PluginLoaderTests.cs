@@ -27,13 +27,14 @@ public class PluginLoaderTests
         Assert.Empty(new plugins::Loader().Load(Path.Combine(dir, "missing")));
     }
 
-    // A new folder holding Search.dll, a plug-in with one public class implementing ICustomSearch.
+    // A new folder holding Search.dll, a plug-in with one public class implementing ICustomSearch
+    // (through an abstract base, beside an interface deriving from it).
     static string PluginDir()
     {
         var dir = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName());
         Directory.CreateDirectory(dir);
         var options = new CompilerParameters(new[] { typeof(ICustomSearch).Assembly.Location }, Path.Combine(dir, "Search.dll"));
-        var result = new CSharpCodeProvider().CompileAssemblyFromSource(options, "public class Search : Google.Desktop.ICustomSearch { }");
+        var result = new CSharpCodeProvider().CompileAssemblyFromSource(options, "public abstract class Base : Google.Desktop.ICustomSearch { } public interface IMore : Google.Desktop.ICustomSearch { } public class Search : Base { }");
         Assert.Empty(result.Errors);
         return dir;
     }
