@@ -23,7 +23,7 @@ namespace Loader
         private void InitializeComponent()
         {
             components = new Container();
-            var componentResourceManager = new ComponentResourceManager(typeof(MainForm));
+            var resources = new ComponentResourceManager(typeof(MainForm));
             checkforupdates = new Button();
             newupdate = new GroupBox();
             button2 = new Button();
@@ -64,7 +64,7 @@ namespace Loader
             ClientSize = new Size(289, 48);
             Controls.Add(newupdate);
             Controls.Add(checkforupdates);
-            Icon = (Icon) componentResourceManager.GetObject("$this.Icon");
+            Icon = (Icon) resources.GetObject("$this.Icon");
             MaximizeBox = false;
             MinimizeBox = false;
             Name = "MainForm";

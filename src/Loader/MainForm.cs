@@ -9,7 +9,7 @@ namespace Loader
 {
     public partial class MainForm : Form
     {
-        public int v = 1;
+        public int latestBuild = 1;
         
         public MainForm()
             => InitializeComponent();
@@ -17,21 +17,18 @@ namespace Loader
         private void CheckForUpdates_Click(object sender, EventArgs e)
         {
             timer1.Start();
-            var str = ConfigurationManager.AppSettings["UpdatePage"];
-            var webRequest2 = WebRequest.Create(str);
-            var response = webRequest2.GetResponse();
-            var streamReader = new StreamReader(response.GetResponseStream());
-            var end = streamReader.ReadToEnd();
+            var response = WebRequest.Create(ConfigurationManager.AppSettings["UpdatePage"]).GetResponse();
+            var page = new StreamReader(response.GetResponseStream()).ReadToEnd();
             response.Close();
-            var num1 = end.IndexOf("<p>") + 3;
-            if (num1 < 3)
+            var start = page.IndexOf("<p>") + 3;
+            if (start < 3)
                 return;
-            var num2 = end.Substring(num1).IndexOf("</p>");
-            if (num2 < 0)
+            var length = page.Substring(start).IndexOf("</p>");
+            if (length < 0)
                 return;
-            var newVersionBuild = end.Substring(num1, num2);
+            var newVersionBuild = page.Substring(start, length);
             if (short.TryParse(newVersionBuild, out var build))
-                v = build;
+                latestBuild = build;
         }
 
         private void MainForm_Load(object sender, EventArgs e)
@@ -46,7 +43,7 @@ namespace Loader
 
         private void timer1_Tick(object sender, EventArgs e)
         {
-            if (v == 1)
+            if (latestBuild == 1)
                 return;
             Size = new Size(305, 169);
             newupdate.Visible = true;
