@@ -67,13 +67,12 @@ namespace GameLoader
             return new HttpClient(handler) { Timeout = timeout };
         }
 
-        private static readonly HttpClient Http = DravonixCdn.CreateClient(TimeSpan.FromSeconds(5));
+        private static readonly HttpClient Http = CreateClient(TimeSpan.FromSeconds(5));
 
         /// <summary>True если хотя бы один хост отвечает (HEAD loader.dll).</summary>
         public static async Task<bool> Ping()
         {
-            string[] array = DravonixCdn.Hosts;
-            foreach (string host in array)
+            foreach (string host in Hosts)
             {
                 // Any failure, a timeout included, moves on to the next host.
                 try
@@ -84,7 +83,7 @@ namespace GameLoader
                         // Adds a five-second token to the client timeout; ResponseHeadersRead lets
                         // the call finish as soon as the headers arrive, without reading a body.
                         using (CancellationTokenSource cts = new CancellationTokenSource(5000))
-                        using (HttpResponseMessage resp = await DravonixCdn.Http.SendAsync(
+                        using (HttpResponseMessage resp = await Http.SendAsync(
                             req, HttpCompletionOption.ResponseHeadersRead, cts.Token))
                         {
                             if (resp.IsSuccessStatusCode)

@@ -103,7 +103,7 @@ namespace GameLoader
             try
             {
                 // Включаем TLS 1.2 и TLS 1.3; если система не принимает TLS 1.3 - только TLS 1.2.
-                ServicePointManager.SecurityProtocol |= (SecurityProtocolType)(3072 | 12288);
+                ServicePointManager.SecurityProtocol |= SecurityProtocolType.Tls12 | SecurityProtocolType.Tls13;
             }
             catch
             {
@@ -264,8 +264,7 @@ namespace GameLoader
                 var sock = e as System.Net.Sockets.SocketException;
                 if (sock != null)
                 {
-                    // 10054 - сброс соединения, 10060 - таймаут, 10061 - отказ в подключении
-                    if (sock.ErrorCode == 10054 || sock.ErrorCode == 10060 || sock.ErrorCode == 10061) down = true;
+                    if (sock.SocketErrorCode == SocketError.ConnectionReset || sock.SocketErrorCode == SocketError.TimedOut || sock.SocketErrorCode == SocketError.ConnectionRefused) down = true;
                 }
             }
             // When error is null the loop does not run, so LastDetail becomes empty and the

@@ -198,7 +198,7 @@ namespace GameLoader
                 using(File.Create(probe)){}File.Delete(probe);
                 cancel.ThrowIfCancellationRequested();
                 string helper=Path.Combine(tempRoot,"updater.exe");
-                var psi=new System.Diagnostics.ProcessStartInfo(helper,"--apply-loader-update "+System.Diagnostics.Process.GetCurrentProcess().Id+" "+SiteUpdater.Quote(Application.ExecutablePath));
+                var psi=new System.Diagnostics.ProcessStartInfo(helper,"--apply-loader-update "+System.Diagnostics.Process.GetCurrentProcess().Id+" "+Quote(Application.ExecutablePath));
                 psi.UseShellExecute=false; psi.CreateNoWindow=true; psi.WorkingDirectory=tempRoot;
                 // handedOff is set only after Process.Start returns, so a start failure still
                 // triggers cleanup.

@@ -132,7 +132,7 @@ namespace GameLoader {
       // True means the process ran the update and should exit. It is returned whether or not the
       // update succeeded.
       if (args.Length==0 || args[0]!="--apply-loader-update") return false;
-      string backup=null, destination=null, source2=null; bool replaced=false;
+      string backup=null, destination=null, newCopy=null; bool replaced=false;
       try {
         try {
           if (args.Length!=4) throw new Exception("Некорректная команда обновления");
@@ -145,10 +145,10 @@ namespace GameLoader {
           if(!destination.EndsWith(".exe",StringComparison.OrdinalIgnoreCase)||destination==Application.ExecutablePath) throw new Exception("Некорректный путь лоадера");
           // Waits until the old process exits so its exe is unlocked.
           Wait(args[1]);
-          source2=destination+"."+Sys.Rand(8)+".new"; backup=destination+"."+Sys.Rand(8)+".bak";
+          newCopy=destination+"."+Sys.Rand(8)+".new"; backup=destination+"."+Sys.Rand(8)+".bak";
           // The copy sits beside the destination for File.Replace and is verified before the swap.
           // The old exe becomes the backup.
-          File.Copy(source,source2); VerifyFile(source2,metadata); File.Replace(source2,destination,backup); replaced=true;
+          File.Copy(source,newCopy); VerifyFile(newCopy,metadata); File.Replace(newCopy,destination,backup); replaced=true;
           using (RegistryKey key=Registry.CurrentUser.CreateSubKey(RegistryPath)) key.SetValue(Receipt,args[3]+":"+Json.Str(metadata,"sha256"));
           var info=new ProcessStartInfo(destination,"--cleanup-loader-update "+Process.GetCurrentProcess().Id+" "+Quote(root)){UseShellExecute=false,WorkingDirectory=Path.GetDirectoryName(destination)};
           Process.Start(info);
@@ -158,7 +158,7 @@ namespace GameLoader {
           if(replaced && File.Exists(backup)) { try{File.Copy(backup,destination,true);File.Delete(backup);}catch{} }
           MessageBox.Show("Не удалось обновить лоадер. Запустите его снова.\n\n"+error.Message,"Loader",MessageBoxButtons.OK,MessageBoxIcon.Error);
         }
-      } finally { if(source2!=null) try{File.Delete(source2);}catch{} }
+      } finally { if(newCopy!=null) try{File.Delete(newCopy);}catch{} }
       return true;
     }
     /// <summary>
