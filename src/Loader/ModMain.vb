@@ -3,13 +3,10 @@ Imports System.Data.SqlClient
 Namespace Loader
 Module ModMain
 
-    Dim d As DateTime
-    Dim ddd As DateTime
     ''' <summary>
     ''' Element 0 is the program path; the command-line arguments follow from index 1.
     ''' </summary>
     Dim arg() As Object = Environment.GetCommandLineArgs()
-    Dim ds As New DataSet
     Dim counter As Integer = 0
     Dim argumente As New clsArgs
     Dim params As New Parameters
@@ -50,8 +47,6 @@ Module ModMain
             Exit Sub
         End If
 
-        Dim aVVpos As Integer = 0
-        Dim aLoadNr As Integer = 0
         If UCase(argumente.Typ) = "ZV" Then
             import_zv()
         End If
@@ -415,7 +410,7 @@ Module ModMain
     End Sub
 
     Private Function get_nrpar00_from_vv(ByVal vvnr As String, ByVal con As SqlConnection) As String
-        Dim strSQL As String = ""
+        Dim nrpar00 As String = ""
         Dim cmd As New SqlCommand
         cmd.CommandText = "dbo.sp_get_nrpar00"
         cmd.CommandType = CommandType.StoredProcedure
@@ -424,18 +419,18 @@ Module ModMain
         cmd.Connection = con
         Try
             cmd.ExecuteNonQuery()
-            strSQL = cmd.Parameters("@nrpar00").Value
-            strSQL = Trim(strSQL)
+            nrpar00 = cmd.Parameters("@nrpar00").Value
+            nrpar00 = Trim(nrpar00)
             ' A partner number of 0 from the procedure means none was found, and it becomes an
             ' empty string.
-            If strSQL = "0" Then
+            If nrpar00 = "0" Then
                 Return ""
             Else
                 ' Other numbers are left-padded to nine digits: 12345 becomes 000012345.
-                While Len(strSQL) < 9
-                    strSQL = "0" & strSQL
+                While Len(nrpar00) < 9
+                    nrpar00 = "0" & nrpar00
                 End While
-                Return strSQL
+                Return nrpar00
             End If
         Catch ex As Exception
             ' Any failure also returns an empty string, including a DBNull output that cannot
@@ -496,7 +491,6 @@ Module ModMain
         cb.SetAllValues = False
         Dim cmd As SqlCommand
         Dim colcount As Integer
-        Dim affectedrecordcount As Integer
         For Each row As DataRow In aDataTable.Rows
 
 
@@ -511,7 +505,7 @@ Module ModMain
                 ' row(col.ColumnName) throws.
                 cmd.Parameters.AddWithValue("@P" & colcount, row(col.ColumnName))
             Next
-            affectedrecordcount = cmd.ExecuteNonQuery
+            cmd.ExecuteNonQuery()
             ' counter is module-wide and counts inserts across all calls.
             counter += 1
         Next
@@ -529,7 +523,6 @@ Module ModMain
         ds.ReadXml(argumente.inputfilename)
         Console.WriteLine("Anzahl Datensätze gelesen:" & ds.Tables(3).Rows.Count)
         Console.WriteLine("Start Import:")
-        Dim dt2 As New DataTable
         ' Both columns are added empty; insert_vv_data fills them row by row before inserting.
         ds.Tables(3).Columns.Add("NRVVG00")
         ds.Tables(3).Columns.Add("NRSPR00")
@@ -1126,14 +1119,11 @@ Module ModMain
 
 
     Private Function format_date(ByVal s As String) As String
-        Dim date_value As String
-        date_value = s
-
         Try
-            If Trim(date_value) <> "" Then
+            If Trim(s) <> "" Then
                 ' yyyy-MM-dd, with any separators, becomes yyyyMMdd. Blank text, or text too short
                 ' for the substrings, is returned as given.
-                Return date_value.Substring(0, 4) & date_value.Substring(5, 2) & date_value.Substring(8, 2)
+                Return s.Substring(0, 4) & s.Substring(5, 2) & s.Substring(8, 2)
             End If
         Catch ex As Exception
             Return s
@@ -1141,22 +1131,19 @@ Module ModMain
         Return s
     End Function
     Private Function format_date1(ByVal s As String) As String
-        Dim date_value As String
-        date_value = s
-
         Try
-            If Trim(date_value) <> "" Then
+            If Trim(s) <> "" Then
                 ' The position of the first hyphen picks the layout. None, or one at the start,
                 ' means ddMMyyyy; position 2 means dd-MM-yyyy; position 4 means yyyy-MM-dd. All
                 ' three come out as yyyyMMdd, and anything else is returned unchanged.
-                If date_value.IndexOf("-") < 1 Then
-                    Return date_value.Substring(4, 4) & date_value.Substring(2, 2) & date_value.Substring(0, 2)
+                If s.IndexOf("-") < 1 Then
+                    Return s.Substring(4, 4) & s.Substring(2, 2) & s.Substring(0, 2)
                 End If
-                If date_value.IndexOf("-") = 2 Then
-                    Return date_value.Substring(6, 4) & date_value.Substring(3, 2) & date_value.Substring(0, 2)
+                If s.IndexOf("-") = 2 Then
+                    Return s.Substring(6, 4) & s.Substring(3, 2) & s.Substring(0, 2)
                 End If
-                If date_value.IndexOf("-") = 4 Then
-                    Return date_value.Substring(0, 4) & date_value.Substring(5, 2) & date_value.Substring(8, 2)
+                If s.IndexOf("-") = 4 Then
+                    Return s.Substring(0, 4) & s.Substring(5, 2) & s.Substring(8, 2)
                 End If
             End If
         Catch ex As Exception
@@ -1404,9 +1391,9 @@ Module ModMain
             ss = ss & arr(11) & Trennzeichen
             ' The text True becomes 1 and anything else 0, so the column receives a digit.
             If arr(12) = "True" Then
-                arr(12) = CStr(1)
+                arr(12) = "1"
             Else
-                arr(12) = CStr(0)
+                arr(12) = "0"
             End If
             ss = ss & arr(12) & Trennzeichen
             ss = ss & arr(13) & Trennzeichen
@@ -1563,9 +1550,9 @@ Module ModMain
             ss = ss & arr(6) & Trennzeichen
             ' True becomes 1 and anything else 0. Needs 12 fields.
             If arr(7) = "True" Then
-                arr(7) = CStr(1)
+                arr(7) = "1"
             Else
-                arr(7) = CStr(0)
+                arr(7) = "0"
             End If
             ss = ss & arr(7) & Trennzeichen
             ss = ss & arr(8) & Trennzeichen
@@ -1629,9 +1616,9 @@ Module ModMain
             ss = ss & arr(1) & Trennzeichen
             ' True becomes 1 and anything else 0. Needs 7 fields.
             If arr(2) = "True" Then
-                arr(2) = CStr(1)
+                arr(2) = "1"
             Else
-                arr(2) = CStr(0)
+                arr(2) = "0"
             End If
             ss = ss & arr(2) & Trennzeichen
             ss = ss & arr(3) & Trennzeichen
