@@ -175,7 +175,6 @@ Public Class HTTP_Tester
     Private Function extractJSON(ar As String) As String
         Dim begin_json As Long
         Dim length_json As Long
-        Dim js2 As String
         ' look for position of first "{"
         begin_json = ar.IndexOf("{")
         ' Everything before the first "{" and after the last "}" is cut off. For x{"a":1}y the
@@ -183,7 +182,6 @@ Public Class HTTP_Tester
         length_json = ar.LastIndexOf("}") - begin_json + 1
         ' A reply without braces, such as an empty line or an HTML page, is shown as an error.
         If begin_json < 0 OrElse length_json < 2 Then Return wrapError("Die Antwort des Servers ist ungültig.")
-        js2 = ar.Substring(begin_json, length_json)
         Return ar.Substring(begin_json, length_json)
     End Function
 

@@ -48,13 +48,11 @@ Public Class cls_customerfile
     End Function
     Public Function countUsedLic(ByVal nbrLicences As Long) As Long
         activateSheet(UserSheetName)
-        Dim i As Long = countUsedCells("winusername", nbrLicences)
-        Return i
+        Return countUsedCells("winusername", nbrLicences)
     End Function
     Public Function countUsedLic() As Long
         activateSheet(UserSheetName)
-        Dim i As Long = countUsedCells("winusername")
-        Return i
+        Return countUsedCells("winusername")
     End Function
     'sucht den Namen eines Range anhand seiner Spaltenbezeichnung
     Private Function getColName(ByVal nam As String, ByVal names As Hashtable) As String

@@ -88,11 +88,7 @@ Public Class cls_excelfile
 
 
     Public Function getArray() As Array
-        Dim rng As Excel.Range
-        Dim a As Array
-        rng = mySheet.UsedRange
-        a = DirectCast(rng.Value, Object(,))
-        Return a
+        Return DirectCast(mySheet.UsedRange.Value, Object(,))
     End Function
 
     Public Function setArray(a As Array) As Boolean
@@ -104,8 +100,6 @@ Public Class cls_excelfile
         ' Counts less one: a 0-based or a 1-based array fills just the cells it holds.
         row = a.GetLength(0) - 1
         col = a.GetLength(1) - 1
-
-        Dim titleCols = New String(a.GetUpperBound(1) - 1) {}
         mySheet.UsedRange.ClearContents()
         rng = mySheet.Range(mySheet.Cells(1, 1), mySheet.Cells(row + 1, col + 1))
         rng.Value = a
@@ -116,12 +110,10 @@ Public Class cls_excelfile
 
     Function searchexpr(expr As String, rangeName As String, nbrLicences As Long) As Boolean
         Dim rowCounter As Long = 0
-        Dim foundRow As Long
         For Each rowCurrent In mySheet.Range(rangeName)
             Dim rowstring As String = rowCurrent.value
             If (Not String.IsNullOrEmpty(rowstring)) Then
                 If (expr.ToUpper() = rowstring.ToUpper()) Then
-                    foundRow = rowCounter
                     Return True
                 End If
             End If

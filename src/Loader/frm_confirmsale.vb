@@ -37,7 +37,7 @@ Public Class frm_confirmsale
         Try
             ' The result is ignored. Only an exception shows the manual instructions and keeps the
             ' dialog open.
-            Dim res As Boolean = utils.OpenEmail("registrierung@vertrieb.example", "Kaufbestaetigungschlüssel", "fuer Freigabecode: " & confkey)
+            utils.OpenEmail("registrierung@vertrieb.example", "Kaufbestaetigungschlüssel", "fuer Freigabecode: " & confkey)
         Catch ex As Exception
             MessageBox.Show(ex.Message & " Bitte kopieren Sie Ihren Freigabecode in eine E-Mail und" & vbCrLf & "senden Sie diese mit der Betreffzeile 'Kaufbestätigung' an 'registrierung@vertrieb.example'.")
             Exit Sub

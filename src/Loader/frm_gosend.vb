@@ -34,7 +34,7 @@ Public Class frm_gosend
     Private Sub btn_send_Click(sender As Object, e As EventArgs) Handles btn_send.Click
         Try
             ' Only an exception keeps the dialog open. Close runs whatever OpenEmail returns.
-            Dim temp As Boolean = utils.OpenEmail("registrierung@lizenzdienst.example", "Registrierung fuer Freigabecode: " & processID, "Lokale Kennung: " & localID)
+            utils.OpenEmail("registrierung@lizenzdienst.example", "Registrierung fuer Freigabecode: " & processID, "Lokale Kennung: " & localID)
         Catch ex As Exception
             ' The dialog stays open so the user can copy both values from txt_actinfo by hand.
             MessageBox.Show(ex.Message & " Bitte kopieren Sie Freigabecode und Lokale Kennung, die Ihnen beim nächsten Programmstart nochmals angezeigt werden," & vbCrLf & "in eine E-Mail und senden Sie diese an 'registrierung@lizenzdienst.example'.")

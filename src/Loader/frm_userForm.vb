@@ -27,8 +27,6 @@ Public Class frm_userForm
     '*******************************************************************************************
     Private Sub frm_userForm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
-        Dim iCount As Integer = DataGridView1.ColumnCount
-
         Dim dt As DataTable
         Try
             ' If reading fails, the file is closed, FormAbort is set and the grid stays empty.
@@ -149,9 +147,6 @@ Public Class frm_userForm
     Private Sub DataGridView1_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs) Handles DataGridView1.CellValueChanged
         ' Header changes report row index -1.
         If e.RowIndex < 0 Then Exit Sub
-        Dim sFirstColumnName = DataGridView1.Columns.Item(0).Name
-        Dim strColName As String = DataGridView1.Columns.Item(3).Name
-        Dim winNameIndex As Integer = DataGridView1.Columns("WinUserName").Index
         Try
             If DataGridView1.Rows(e.RowIndex).Cells("WinUserName").Value = "" Then
                 Exit Sub

@@ -1,4 +1,4 @@
-Namespace loader
+Namespace Loader
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class main_loader
     Inherits System.Windows.Forms.Form

@@ -1,4 +1,4 @@
-Namespace loader
+Namespace Loader
 ''' <summary>
 ''' White pixels inside the loading image also turn see-through, via TransparencyKey.
 ''' </summary>

@@ -133,22 +133,13 @@ Module utils
     Public Function migrateCustomerfile(ByVal customerFileNameOld As String) As Boolean
 
         Dim obj As cls_customerfile
-        Dim tk1 As Long
-        Dim tk2 As String
-        Dim stk1Text As String
-        Dim stk2Text As String
-        Dim stk3Text As String
-        Dim sheetName As String
+        Dim row As Long
+        Dim userName As String
 
 
 
         Try
             obj = New cls_customerfile(customerFileNameOld)
-
-            sheetName = "Lizenzen"
-            stk3Text = "Role"
-            stk2Text = "WinUserName"
-            stk1Text = "Leitung"
 
             With obj.myBook
                 .Protect(PASSWORD, Structure:=False, Windows:=False)
@@ -167,7 +158,7 @@ Module utils
                 .Names.Add(RG_STANDIN_START, .Worksheets(STANDBY).Columns("c:c"))
                 .Names.Add(RG_STANDIN_END, .Worksheets(STANDBY).Columns("d:d"))
 
-                .Names.Add(stk3Text, .Worksheets(sheetName).Columns("d:d"))
+                .Names.Add(cls_customerfile.ColUserRole, .Worksheets(cls_customerfile.UserSheetName).Columns("d:d"))
 
                 .Names.Add("encryption", .Worksheets("Kunde").Columns("p:p"))
                 .Worksheets("Kunde").range("encryption").rows(2) = "on"
@@ -182,17 +173,16 @@ Module utils
                     .visible = False
                 End With
 
-                With .Worksheets(sheetName)
-                    obj.setSheet(sheetName)
+                With .Worksheets(cls_customerfile.UserSheetName)
+                    obj.setSheet(cls_customerfile.UserSheetName)
                     Dim lastRows(,) As Object = obj.getArray()
                     Dim rowsUpper As Long = lastRows.GetUpperBound(0)
-                    Dim colUpper As Long = lastRows.GetUpperBound(1)
 
-                    .Range(stk3Text).Rows(1).Value = "Rolle"
-                    For tk1 = 2 To rowsUpper
-                        tk2 = CType(.Range(stk2Text).rows(tk1).value(), String)
-                        If Len(tk2) > 1 Then
-                            .Range(stk3Text).Rows(tk1).Value = stk1Text
+                    .Range(cls_customerfile.ColUserRole).Rows(1).Value = "Rolle"
+                    For row = 2 To rowsUpper
+                        userName = CType(.Range(cls_customerfile.ColUserName).rows(row).value(), String)
+                        If Len(userName) > 1 Then
+                            .Range(cls_customerfile.ColUserRole).Rows(row).Value = cls_customerfile.RoleAdmin
                         End If
                     Next
                     .visible = False

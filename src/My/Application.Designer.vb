@@ -19,7 +19,7 @@ Namespace My
 
         <Global.System.Diagnostics.DebuggerStepThroughAttribute()> _
         Protected Overrides Sub OnCreateSplashScreen()
-            Me.SplashScreen = Global.loader.main_loader
+            Me.SplashScreen = Global.Loader.main_loader
         End Sub
     End Class
 End Namespace

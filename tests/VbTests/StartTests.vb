@@ -9,7 +9,7 @@ Public Class StartTests
 
     <Fact>
     Public Sub LicenceManagerShowsSplashAndStartForm()
-        Using splash As New loader.main_loader(), start As New Loader.frm_startup()
+        Using splash As New Loader.main_loader(), start As New Loader.frm_startup()
             splash.Show()
             start.Show()
             Application.DoEvents()
